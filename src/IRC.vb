@@ -1,4 +1,3 @@
-Imports System.Windows.Forms.Control
 
 Public Class IRC
     Public Shared Function GrabNick(ByRef rawByte() As Byte, ByRef OldNick As String) As String

@@ -403,6 +403,7 @@ Partial Class MainForm
         '
         'ListView_IP
         '
+        Me.ListView_IP.ContextMenuStrip = ContextMenuStrip3
         Me.ListView_IP.Columns.AddRange(New System.Windows.Forms.ColumnHeader() {Me.CH_NAME, Me.CH_IP})
         Me.ListView_IP.FullRowSelect = True
         Me.ListView_IP.GridLines = True
