@@ -37,3 +37,8 @@ Public Structure ProxyObject
     Public RemotePort As UShort
     Public LocalPort As UShort
 End Structure
+
+Public Structure UserInfo
+    Public Name As String
+    Public IP As Byte()
+End Structure

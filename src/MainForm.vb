@@ -315,11 +315,11 @@ Public Class MainForm
     End Sub
 
     Public Sub ShowWindow()
-        ' The window is restored from minimized first so that it shows at its fixed size.
+        ' The window is restored from minimized first so that it shows at its fixed size, the
+        ' designer's size as the font scaled it.
         If WindowState = FormWindowState.Minimized Then Me.WindowState = FormWindowState.Normal
         SetPreferenceToObj()
         Me.Visible = True
-        Me.Size = New System.Drawing.Size(New System.Drawing.Point(474, 329))
         Activate()
     End Sub
 

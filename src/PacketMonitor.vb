@@ -43,7 +43,12 @@ Public Class PacketMonitor
     Private Sub Create(ByRef IP As IPAddress)
         Dim Monitor As New StateObject
 
-        Monitor.worksocket = New System.Net.Sockets.Socket(AddressFamily.InterNetwork, SocketType.Raw, System.Net.Sockets.ProtocolType.IP)
+        Try
+            Monitor.worksocket = New System.Net.Sockets.Socket(AddressFamily.InterNetwork, SocketType.Raw, System.Net.Sockets.ProtocolType.IP)
+        Catch ex As Exception
+            APP.RaiseErr(2)
+            Exit Sub
+        End Try
 
         Try
 

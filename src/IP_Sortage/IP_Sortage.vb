@@ -15,7 +15,13 @@ Module IP_Sortage
         Dim strHostName As String = Dns.GetHostName()
 
         ' PC のホスト名を指定して Dns.GetHostEntry メソッドを呼び出す。
-        Dim ipEntry As IPHostEntry = Dns.GetHostEntry(strHostName.TrimEnd(".") & ".")
+        Dim ipEntry As IPHostEntry
+        Try
+            ipEntry = Dns.GetHostEntry(strHostName.TrimEnd(".") & ".")
+        Catch ex As Exception
+            APP.RaiseErr(1)
+            Exit Sub
+        End Try
         ' ホストに関連付けられている IP アドレスを反復処理する。
         For Each ipAddr As IPAddress In ipEntry.AddressList
             ' Only IPv4 addresses get a monitor, matching the InterNetwork raw socket. The
