@@ -122,12 +122,13 @@ Public Class APP
     End Sub
 
     ''' <summary>
-    ''' Closes the forwarded ports and leaves through the message loop. The private overload ends
-    ''' the process at once without closing ports.
+    ''' Closes the forwarded ports, on this thread so that leaving does not cut the close short,
+    ''' and leaves through the message loop. The private overload ends the process at once
+    ''' without closing ports.
     ''' </summary>
     Public Shared Sub Quit()
         MainForm.NotifyIcon.Visible = False
-        Port_Forwarding.Port_Forwarding.Close(Consts.Preference.PORTS, False)
+        Port_Forwarding.Port_Forwarding.Close(Consts.Preference.PORTS, True)
         Application.Exit()
     End Sub
 
