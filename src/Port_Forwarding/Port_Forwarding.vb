@@ -71,10 +71,11 @@ Module Port_Forwarding
         ' any actions needed.
         Try
             ' Only a fully successful task sets WORK_UPnP and refreshes the title; failures and
-            ' exceptions change nothing.
+            ' exceptions change nothing. The title is refreshed on the form's own thread, whose
+            ' MainForm is the one shown.
             If threadMethodDlgInstance.EndInvoke(ar).Success Then
                 Consts.WORK_UPnP = True
-                MainForm.SetLabelTitle()
+                Application.OpenForms(0).Invoke(New PacketMonitor.InvokeDelegate(AddressOf PacketMonitor.SetLabelTitle))
             End If
         Catch ex As Exception
         End Try
