@@ -30,12 +30,22 @@ Public Module TheProgram
     End Function
 
     ''' <summary>
-    ''' Quits through APP.Quit and starts again, from a new config.xml when Fresh.
+    ''' Quits as APP.Unload does once the settings are dealt with.
+    ''' </summary>
+    Public Sub Quit()
+        Start()
+        UI(Sub()
+               Form.HideWindow()
+               APP.Quit()
+           End Sub)
+        Assert.True(UIThread.Join(20000))
+    End Sub
+
+    ''' <summary>
+    ''' Quits and starts again, from a new config.xml when Fresh.
     ''' </summary>
     Public Function Restart(Optional ByVal Fresh As Boolean = False) As MainForm
-        Start()
-        UI(Sub() APP.Quit())
-        UIThread.Join(20000)
+        Quit()
         If Fresh Then IO.File.Delete(ConfigFile)
         Return Start()
     End Function

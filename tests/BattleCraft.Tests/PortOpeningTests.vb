@@ -12,16 +12,17 @@ Public Class PortOpeningTests
                F.BTN_SAVE.PerformClick()
                F.ShowWindow()
            End Sub)
-        WaitFor(Function() Consts.WORK_UPnP)
         WaitFor(Function() UI(Function() F.LABEL_TITLE.Text.Contains("Port開放：成功")))
         For Each Protocol As ProtocolType In {ProtocolType.Tcp, ProtocolType.Udp}
             Assert.True(UPnPClient.GetPortStatus(6112, Protocol, "BattleCraft"))
         Next
 
-        Restart()
+        Quit()
         For Each Protocol As ProtocolType In {ProtocolType.Tcp, ProtocolType.Udp}
             Assert.False(UPnPClient.GetPortStatus(6112, Protocol, "BattleCraft"))
         Next
+        Consts.Preference.UseUPnP = False
+        XML.Save(False)
     End Sub
 End Class
 
