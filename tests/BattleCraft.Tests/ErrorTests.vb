@@ -32,16 +32,20 @@ Public Class ErrorTests
         End Using
     End Function
 
+    Private Shared Function Windows() As String()
+        Return Xdotool("search --onlyvisible --name ""^BattleCraft 1.0.0$""").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
+    End Function
+
     ''' <summary>
-    ''' Waits for a message box of the program's to show and presses Enter on it.
+    ''' Waits for a message box of the program's, a window not among Shown, and presses Enter on it.
     ''' </summary>
-    Private Shared Sub PressEnterOnTheMessage()
-        Dim Box As String = ""
+    Private Shared Sub PressEnterOnTheMessage(ByVal Shown() As String)
+        Dim Box As String = Nothing
         WaitFor(Function()
-                    Box = Xdotool("search --onlyvisible --name ""^BattleCraft 1.0.0$""")
-                    Return Box <> ""
+                    Box = Windows.Except(Shown).FirstOrDefault
+                    Return Box IsNot Nothing
                 End Function, 30)
-        Xdotool("windowfocus --sync " & Box.Split(CChar(vbLf))(0) & " key Return")
+        Xdotool("windowfocus --sync " & Box & " key Return")
     End Sub
 
     <Fact>
@@ -50,8 +54,9 @@ Public Class ErrorTests
         Try
             WaitFor(Function() IO.File.Exists(IO.Path.Combine(Folder, "config.xml")), 30)
             Threading.Thread.Sleep(3000)
+            Dim Shown() As String = Windows()
             Using Second As Process = Run()
-                PressEnterOnTheMessage()
+                PressEnterOnTheMessage(Shown)
                 Assert.True(Second.WaitForExit(10000))
             End Using
             Assert.False(First.HasExited)
@@ -63,8 +68,9 @@ Public Class ErrorTests
     <Fact>
     Public Sub ABrokenConfigXmlEndsTheProgramAndIsLeftAsItIs()
         IO.File.WriteAllText(IO.Path.Combine(Folder, "config.xml"), "<PreferenceData><PORTS>")
+        Dim Shown() As String = Windows()
         Using Program As Process = Run()
-            PressEnterOnTheMessage()
+            PressEnterOnTheMessage(Shown)
             Assert.True(Program.WaitForExit(10000))
         End Using
         Assert.Equal("<PreferenceData><PORTS>", IO.File.ReadAllText(IO.Path.Combine(Folder, "config.xml")))

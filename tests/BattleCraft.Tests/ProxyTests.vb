@@ -52,6 +52,7 @@ Public Class ProxyTests
         Finally
             Consts.Preference.IRC_USEPROXY = False
             XML.Save(False)
+            Restart()
         End Try
     End Sub
 

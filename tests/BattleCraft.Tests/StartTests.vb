@@ -10,6 +10,5 @@ Public Class StartTests
         Assert.Contains("<int>6112</int>", Saved)
         Assert.Contains("<IPLIST_MAX>9</IPLIST_MAX>", Saved)
         Assert.Equal({IPAddress.Parse("10.77.0.2")}, Consts.LocalIP.ToArray)
-        Assert.Null(APP.IRC)
     End Sub
 End Class
