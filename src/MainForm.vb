@@ -514,7 +514,9 @@ Public Class MainForm
             If MsgBox("この設定の変更を有効にするには、" & APP.Name & "を再起動する必要があります。" & vbCrLf & vbCrLf & _
             "今すぐ再起動しますか？", vbYesNo Or vbInformation, APP.Name & " - " & APP.Version) = MsgBoxResult.Yes Then
                 ' The setting is saved before Restart so the new process starts with the changed
-                ' proxy choice.
+                ' proxy choice. The window is hidden first, so that the Closing handler lets
+                ' Restart's close through instead of cancelling it.
+                HideWindow()
                 Preferences.Preferences.SavePreference()
                 Application.Restart()
             End If
