@@ -20,8 +20,16 @@ Public Class ErrorTests
         IO.Directory.Delete(Folder, True)
     End Sub
 
-    Private Function Run() As Process
-        Return Process.Start(New ProcessStartInfo(IO.Path.Combine(Folder, "BattleCraft"), "BattleCraft.exe") With {.WorkingDirectory = Folder, .UseShellExecute = False})
+    ''' <summary>
+    ''' Starts the copy; with Hosts, in a mount namespace where that file is /etc/hosts.
+    ''' </summary>
+    Private Function Run(Optional ByVal Hosts As String = Nothing) As Process
+        Dim Start As New ProcessStartInfo(IO.Path.Combine(Folder, "BattleCraft"), "BattleCraft.exe") With {.WorkingDirectory = Folder, .UseShellExecute = False}
+        If Hosts IsNot Nothing Then
+            Start.Arguments = "-m sh -c ""mount --bind " & Hosts & " /etc/hosts && exec ./BattleCraft BattleCraft.exe"""
+            Start.FileName = "unshare"
+        End If
+        Return Process.Start(Start)
     End Function
 
     Private Shared Function Xdotool(ByVal Arguments As String) As String
@@ -37,15 +45,17 @@ Public Class ErrorTests
     End Function
 
     ''' <summary>
-    ''' Waits for a message box of the program's, a window not among Shown, and presses Enter on it.
+    ''' Waits for a message box of the program's, a window not among Shown, and clicks its OK
+    ''' button, at the middle of its foot.
     ''' </summary>
-    Private Shared Sub PressEnterOnTheMessage(ByVal Shown() As String)
+    Private Shared Sub ClickOKOnTheMessage(ByVal Shown() As String)
         Dim Box As String = Nothing
         WaitFor(Function()
                     Box = Windows.Except(Shown).FirstOrDefault
                     Return Box IsNot Nothing
                 End Function, 30)
-        Xdotool("windowfocus --sync " & Box & " key Return")
+        Dim Geometry As Dictionary(Of String, Integer) = Xdotool("getwindowgeometry --shell " & Box).Split(CChar(vbLf)).ToDictionary(Function(L) L.Split("="c)(0), Function(L) CInt(L.Split("="c)(1)))
+        Xdotool("mousemove " & (Geometry("X") + Geometry("WIDTH") \ 2) & " " & (Geometry("Y") + Geometry("HEIGHT") - 23) & " click 1")
     End Sub
 
     <Fact>
@@ -56,7 +66,7 @@ Public Class ErrorTests
             Threading.Thread.Sleep(3000)
             Dim Shown() As String = Windows()
             Using Second As Process = Run()
-                PressEnterOnTheMessage(Shown)
+                ClickOKOnTheMessage(Shown)
                 Assert.True(Second.WaitForExit(10000))
             End Using
             Assert.False(First.HasExited)
@@ -70,9 +80,20 @@ Public Class ErrorTests
         IO.File.WriteAllText(IO.Path.Combine(Folder, "config.xml"), "<PreferenceData><PORTS>")
         Dim Shown() As String = Windows()
         Using Program As Process = Run()
-            PressEnterOnTheMessage(Shown)
+            ClickOKOnTheMessage(Shown)
             Assert.True(Program.WaitForExit(10000))
         End Using
         Assert.Equal("<PreferenceData><PORTS>", IO.File.ReadAllText(IO.Path.Combine(Folder, "config.xml")))
+    End Sub
+
+    <Fact>
+    Public Sub AHostNameThatDoesNotResolveEndsTheProgram()
+        Dim Hosts As String = IO.Path.Combine(Folder, "hosts")
+        IO.File.WriteAllText(Hosts, "127.0.0.1 localhost" & vbLf)
+        Dim Shown() As String = Windows()
+        Using Program As Process = Run(Hosts)
+            ClickOKOnTheMessage(Shown)
+            Assert.True(Program.WaitForExit(10000))
+        End Using
     End Sub
 End Class
