@@ -30,6 +30,8 @@ Public Class IrcDetectionTests
                                                    ":irc 352 me #bc ~dan 127.0.0.11 irc dan H :0 Dan" & vbCrLf))
         Assert.Equal(IPAddress.Parse(Here), Consts.IRC_Monitor_LocalIP)
         Assert.True(UI(Function() F.MENU_ENABLE.Enabled AndAlso F.MENU_ENABLE.Checked AndAlso Not F.IconAnimator.Enabled))
+        Assert.True(UI(Function() F.Visible))
+        UI(Sub() F.HideWindow())
         Assert.Equal({"cat 127.0.0.10", "ann 127.0.0.8"}, Rows(F))
         Assert.Equal({"cat", "ann"}, Consts.Preference.IP_LIST.Select(Function(U) U.Name))
         Assert.Equal("bob", IP_Collection.IP2Nick.GetNick({127, 0, 0, 9}))
