@@ -10,7 +10,7 @@ Public Class ErrorTests
     Public Sub New()
         Dim Built As String = IO.Path.GetDirectoryName(New Uri(GetType(APP).Assembly.CodeBase).LocalPath)
         IO.Directory.CreateDirectory(Folder)
-        For Each File As String In IO.Directory.GetFiles(Built, "BattleCraft.exe*").Concat(IO.Directory.GetFiles(Built, "System.*.dll"))
+        For Each File As String In IO.Directory.GetFiles(Built, "BattleCraft.exe*").Concat(IO.Directory.GetFiles(Built, "*.dll"))
             IO.File.Copy(File, IO.Path.Combine(Folder, IO.Path.GetFileName(File)))
         Next
         IO.File.Copy("/usr/bin/mono-sgen", IO.Path.Combine(Folder, "BattleCraft"))
