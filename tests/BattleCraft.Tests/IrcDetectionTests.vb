@@ -3,7 +3,6 @@
 ''' through PacketFilter.Entry as the packet monitor would.
 ''' </summary>
 Public Class IrcDetectionTests
-    Private Const Here As String = "10.77.0.2"
 
     Private Shared Function Listen(ByVal ParamArray Channels() As String) As MainForm
         Dim F As MainForm = Restart()

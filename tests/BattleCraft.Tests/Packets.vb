@@ -2,6 +2,11 @@
 ''' Builds the IPv4 packets, header included, that the packet monitor would hand PacketFilter.Entry.
 ''' </summary>
 Public Module Packets
+    ''' <summary>
+    ''' This PC's address in the battlecraft network namespace (stubs/network).
+    ''' </summary>
+    Public Const Here As String = "10.77.0.2"
+
     Public Function IPv4(ByVal Protocol As Byte, ByVal Source As String, ByVal Destination As String, ByVal Body() As Byte) As StateObject
         Dim P As New List(Of Byte)({&H45, 0, (20 + Body.Length) >> 8, (20 + Body.Length) And &HFF, 0, 0, 0, 0, 64, Protocol, 0, 0})
         P.AddRange(IPAddress.Parse(Source).GetAddressBytes)

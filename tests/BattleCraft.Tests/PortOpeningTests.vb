@@ -32,10 +32,10 @@ Public Class UPnPClientTests
         Dim G As New Stubs.Gateway("127.0.0.5")
         G.Start()
         Try
-            G.Mappings("7100/UDP") = {"10.77.0.2", "Other program"}
-            Assert.False(UPnPClient.GetPortStatus("10.77.0.2", "127.0.0.5", 7100, ProtocolType.Udp, "BattleCraft"))
-            Assert.True(UPnPClient.OpenFirewallPort("10.77.0.2", "127.0.0.5", 7100, ProtocolType.Udp))
-            Assert.True(UPnPClient.GetPortStatus("10.77.0.2", "127.0.0.5", 7100, ProtocolType.Udp, "BattleCraft"))
+            G.Mappings("7100/UDP") = {Here, "Other program"}
+            Assert.False(UPnPClient.GetPortStatus(Here, "127.0.0.5", 7100, ProtocolType.Udp, "BattleCraft"))
+            Assert.True(UPnPClient.OpenFirewallPort(Here, "127.0.0.5", 7100, ProtocolType.Udp))
+            Assert.True(UPnPClient.GetPortStatus(Here, "127.0.0.5", 7100, ProtocolType.Udp, "BattleCraft"))
         Finally
             G.Stop()
         End Try
@@ -46,9 +46,9 @@ Public Class UPnPClientTests
         Dim G As New Stubs.Gateway("127.0.0.6", "urn:schemas-upnp-org:service:WANPPPConnection:1")
         G.Start()
         Try
-            Assert.True(UPnPClient.OpenFirewallPort("10.77.0.2", "127.0.0.6", 7200, ProtocolType.Tcp))
-            Assert.Equal({"10.77.0.2", "BattleCraft"}, G.Mappings("7200/TCP"))
-            Assert.True(UPnPClient.CloseFirewallPort("10.77.0.2", "127.0.0.6", 7200, ProtocolType.Tcp))
+            Assert.True(UPnPClient.OpenFirewallPort(Here, "127.0.0.6", 7200, ProtocolType.Tcp))
+            Assert.Equal({Here, "BattleCraft"}, G.Mappings("7200/TCP"))
+            Assert.True(UPnPClient.CloseFirewallPort(Here, "127.0.0.6", 7200, ProtocolType.Tcp))
             Assert.Empty(G.Mappings)
         Finally
             G.Stop()

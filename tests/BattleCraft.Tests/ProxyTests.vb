@@ -3,7 +3,6 @@
 ''' 127.0.0.1:6667.
 ''' </summary>
 Public Class ProxyTests
-    Private Const Here As String = "10.77.0.2"
 
     Private Shared Sub PointAtTheServer(ByVal LocalPort As Integer)
         With Consts.Preference

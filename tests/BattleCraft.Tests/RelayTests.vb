@@ -2,7 +2,6 @@
 ''' The UDP relay (J12) and the realtime game search (J13), fed through PacketFilter.Entry.
 ''' </summary>
 Public Class RelayTests
-    Private Const Here As String = "10.77.0.2"
 
     Private Shared Sub List(ByVal Ports() As Integer, ByVal ParamArray Addresses() As String)
         Start()
@@ -44,7 +43,7 @@ Public Class RelayTests
     Public Sub RenewedChecksumIsTheChecksumForTheNewDestination()
         Dim Sent As StateObject = Udp("192.0.2.10", "255.255.255.255", 6112, 6112, {&HF7, &H2F, 5, 0, 9})
         Dim Datagram() As Byte = Sent.buffer.Skip(20).ToArray
-        For Each Destination As String In {"10.77.0.2", "198.51.100.255", "0.0.0.1"}
+        For Each Destination As String In {Here, "198.51.100.255", "0.0.0.1"}
             Dim Renewed() As Byte = UDP_Packet.PacketForwarding.Edit.Renew(Datagram, IPAddress.Parse(Destination).GetAddressBytes)
             Assert.Equal(0, Checksum("192.0.2.10", Destination, Renewed))
         Next

@@ -9,6 +9,6 @@ Public Class StartTests
         Assert.Contains("<IRC_SERVER>irc.tokyo.wide.ad.jp (IRCnet)</IRC_SERVER>", Saved)
         Assert.Contains("<int>6112</int>", Saved)
         Assert.Contains("<IPLIST_MAX>9</IPLIST_MAX>", Saved)
-        Assert.Equal({IPAddress.Parse("10.77.0.2")}, Consts.LocalIP.ToArray)
+        Assert.Equal({IPAddress.Parse(Here)}, Consts.LocalIP.ToArray)
     End Sub
 End Class

@@ -47,7 +47,7 @@ Public Class TrayTests
         Assert.Equal(APP.Version_Name & vbCrLf & vbCrLf & "IRCモニタ：検索中" & vbCrLf & "UDP転送：待機中" & vbCrLf &
                      "Port開放：しない" & vbCrLf & "パケットモニタ：停止", Status())
 
-        Consts.IRC_Monitor_LocalIP = IPAddress.Parse("10.77.0.2")
+        Consts.IRC_Monitor_LocalIP = IPAddress.Parse(Here)
         Consts.WORK_PACKETSENDER = True
         Consts.Preference.UseUPnP = True
         Consts.WORK_UPnP = False
