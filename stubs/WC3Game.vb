@@ -58,10 +58,10 @@ Public Class WC3Game
     End Function
 
     ''' <summary>
-    ''' Game flags, map width and height, map checksum, then map path and host name.
+    ''' Game flags, a zero byte, map width and height, map checksum, then map path and host name.
     ''' </summary>
     Private Function StatString() As Byte()
-        Dim S As New List(Of Byte)({2, &H48, 6, 0, &H74, 0, &H74, 0, &H12, &H34, &H56, &H78})
+        Dim S As New List(Of Byte)({2, &H48, 6, 0, 0, &H74, 0, &H74, 0, &H12, &H34, &H56, &H78})
         S.AddRange(Encoding.UTF8.GetBytes(MapPath)) : S.Add(0)
         S.AddRange(Encoding.UTF8.GetBytes(HostName)) : S.Add(0)
         S.Add(0)

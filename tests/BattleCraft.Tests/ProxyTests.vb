@@ -76,7 +76,7 @@ Public Class ProxyTests
     <Fact>
     Public Sub AGameCreatedIsToldToTheClientAndTheChannelsOncePerGame()
         Consts.Preference.AnnounceGameCreation = True
-        Dim Game As New Stubs.WC3Game
+        Dim Game As New Stubs.WC3Game With {.MapPath = "EchoIsles.w3m"}
         Game.Start()
         Using Bob As New IrcClient(6667, "bob2"), Ann As IrcClient = Connect(6670, "ann2")
             Bob.Send("JOIN #bc")
@@ -85,7 +85,7 @@ Public Class ProxyTests
             Dim Created() As Byte = WC3Packet(&H31, {&H50, &H58, &H33, &H57, 26, 0, 0, 0, 42, 0, 0, 0})
             PacketFilter.Entry(Udp(Here, "255.255.255.255", 6112, 6112, Created))
             PacketFilter.Entry(Udp(Here, "255.255.255.255", 6112, 6112, Created))
-            Dim Told As String = Chr(2) & "WarCraft 3のゲームを作成(" & Chr(3) & "04127.0.0.3" & Chr(15) & Chr(2) & ") - [(2)BootyBay.w3m]" & Chr(15)
+            Dim Told As String = Chr(2) & "WarCraft 3のゲームを作成(" & Chr(3) & "04127.0.0.3" & Chr(15) & Chr(2) & ") - [EchoIsles.w3m]" & Chr(15)
             Assert.Equal(":BattleCraft@1.0.0 NOTICE #bc :" & Told, Ann.WaitFor("NOTICE"))
             Assert.Equal(":ann2!~ann2@127.0.0.1 PRIVMSG #bc :" & Told, Bob.WaitFor("PRIVMSG"))
             Assert.Null(Ann.WaitFor("NOTICE"))
