@@ -515,9 +515,11 @@ Public Class MainForm
             "今すぐ再起動しますか？", vbYesNo Or vbInformation, APP.Name & " - " & APP.Version) = MsgBoxResult.Yes Then
                 ' The setting is saved before Restart so the new process starts with the changed
                 ' proxy choice. The window is hidden first, so that the Closing handler lets
-                ' Restart's close through instead of cancelling it.
+                ' Restart's close through instead of cancelling it. As in APP.Quit, the tray icon
+                ' is taken off before the exit, so that its finalizer does not crash the old copy.
                 HideWindow()
                 Preferences.Preferences.SavePreference()
+                NotifyIcon.Visible = False
                 Application.Restart()
             End If
         End If
