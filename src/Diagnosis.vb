@@ -17,13 +17,11 @@ Public Class CheckUDP
             SendRawSock.Bind(New IPEndPoint(IPAddress.Any, 6112))
 
             SendRawSock.Connect(New IPEndPoint(IPAddress.Parse("127.0.0.1"), 6112))
-            ' No callback is given and the result is never awaited, so only the setup calls can
-            ' fail this check, not the delivery.
+            ' No callback is given and the result is never awaited. An ordinary datagram socket
+            ' works without administrator rights, so this attempt does not pass the check.
             SendRawSock.BeginSend(Buffer, 0, Buffer.Length, SocketFlags.None, Nothing, Nothing)
             SendRawSock.Shutdown(SocketShutdown.Both)
             SendRawSock.Close()
-
-            SendRawTestFlag = True
         Catch ex As Exception
         End Try
 
@@ -33,11 +31,12 @@ Public Class CheckUDP
             Dim SendRawSock As New Socket(AddressFamily.InterNetwork, SocketType.Raw, ProtocolType.Udp)
             SendRawSock.Blocking = False
             SendRawSock.BeginSendTo(Buffer, 0, Buffer.Length, SocketFlags.None, New IPEndPoint(IPAddress.Parse("127.0.0.1"), 6112), Nothing, Nothing)
+
+            ' The check passes once a raw socket could be made and sent on. Shutdown on a socket
+            ' that was never connected may still fail, as it does on Linux.
+            SendRawTestFlag = True
             SendRawSock.Shutdown(SocketShutdown.Both)
             SendRawSock.Close()
-
-            ' Either attempt succeeding is enough; the flag is never reset to False.
-            SendRawTestFlag = True
         Catch ex As Exception
             'no op
         End Try
@@ -81,7 +80,12 @@ Public Class CheckUDP
 
         Call MsgBox(Msg, MsgBoxStyle.Critical, APP.Name + " - " + APP.Version)
         Call MsgBox(APP.Name + " を終了します。", MsgBoxStyle.Critical, APP.Name + " - " + APP.Version)
+        ' As in APP.Unload, the window is hidden first, so that the Closing handler does not offer
+        ' to save the settings into a new config.xml. Application.Exit only posts the close, so
+        ' the process ends here and Initialize does not go on to write config.xml either.
+        MainForm.HideWindow()
         APP.Quit()
+        End
     End Sub
 
 End Class

@@ -21,13 +21,17 @@ Public Class ErrorTests
     End Sub
 
     ''' <summary>
-    ''' Starts the copy; with Hosts, in a mount namespace where that file is /etc/hosts.
+    ''' Starts the copy; with Hosts, in a mount namespace where that file is /etc/hosts; with
+    ''' NoRawSockets, without the right to make raw sockets.
     ''' </summary>
-    Private Function Run(Optional ByVal Hosts As String = Nothing) As Process
+    Private Function Run(Optional ByVal Hosts As String = Nothing, Optional ByVal NoRawSockets As Boolean = False) As Process
         Dim Start As New ProcessStartInfo(IO.Path.Combine(Folder, "BattleCraft"), "BattleCraft.exe") With {.WorkingDirectory = Folder, .UseShellExecute = False}
         If Hosts IsNot Nothing Then
             Start.Arguments = "-m sh -c ""mount --bind " & Hosts & " /etc/hosts && exec ./BattleCraft BattleCraft.exe"""
             Start.FileName = "unshare"
+        ElseIf NoRawSockets Then
+            Start.Arguments = "--bounding-set -net_raw ./BattleCraft BattleCraft.exe"
+            Start.FileName = "setpriv"
         End If
         Return Process.Start(Start)
     End Function
@@ -41,14 +45,14 @@ Public Class ErrorTests
     End Function
 
     Private Shared Function Windows() As String()
-        Return Xdotool("search --onlyvisible --name ""^BattleCraft 1.0.0$""").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
+        Return Xdotool("search --onlyvisible --name ""^BattleCraft (- )?1.0.0$""").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
     End Function
 
     ''' <summary>
     ''' Waits for a message box of the program's, a window not among Shown, and clicks its OK
-    ''' button, at the middle of its foot.
+    ''' button, at the middle of its foot. Returns the box.
     ''' </summary>
-    Private Shared Sub ClickOKOnTheMessage(ByVal Shown() As String)
+    Private Shared Function ClickOKOnTheMessage(ByVal Shown() As String) As String
         Dim Box As String = Nothing
         WaitFor(Function()
                     Box = Windows.Except(Shown).FirstOrDefault
@@ -56,7 +60,8 @@ Public Class ErrorTests
                 End Function, 30)
         Dim Geometry As Dictionary(Of String, Integer) = Xdotool("getwindowgeometry --shell " & Box).Split(CChar(vbLf)).ToDictionary(Function(L) L.Split("="c)(0), Function(L) CInt(L.Split("="c)(1)))
         Xdotool("mousemove " & (Geometry("X") + Geometry("WIDTH") \ 2) & " " & (Geometry("Y") + Geometry("HEIGHT") - 23) & " click 1")
-    End Sub
+        Return Box
+    End Function
 
     <Fact>
     Public Sub ASecondCopyIsRefusedAndEnds()
@@ -95,5 +100,16 @@ Public Class ErrorTests
             ClickOKOnTheMessage(Shown)
             Assert.True(Program.WaitForExit(10000))
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub AFirstStartWithoutRawSocketsEndsWithoutWritingConfigXml()
+        Dim Shown() As String = Windows()
+        Using Program As Process = Run(NoRawSockets:=True)
+            Dim Reason As String = ClickOKOnTheMessage(Shown)
+            ClickOKOnTheMessage(Shown.Concat({Reason}).ToArray)
+            Assert.True(Program.WaitForExit(10000))
+        End Using
+        Assert.False(IO.File.Exists(IO.Path.Combine(Folder, "config.xml")))
     End Sub
 End Class
