@@ -18,9 +18,9 @@ Public Class IRC
         Dim str As String
         Dim lines() As String = Split(Math.Byte2Str(rawByte, "iso-2022-jp"), vbCrLf)
         For Each str In lines
-            ' This matches any user's JOIN that has a user@host prefix, not only MyNick. The last
-            ' matching line in the chunk sets GlobalIP.
-            If System.Text.RegularExpressions.Regex.IsMatch(str, "^:[^ ]+@[^ ]+ JOIN", Text.RegularExpressions.RegexOptions.IgnoreCase) Then
+            ' Only MyNick's own JOIN with a user@host prefix matches. The last matching line in
+            ' the chunk sets GlobalIP.
+            If System.Text.RegularExpressions.Regex.IsMatch(str, "^:" & System.Text.RegularExpressions.Regex.Escape(MyNick) & "![^ ]+@[^ ]+ JOIN", Text.RegularExpressions.RegexOptions.IgnoreCase) Then
                 Dim NICKp As String = TCP_Filter.PeekHost(str)
                 Consts.GlobalIP = Socks.IsIPValid(NICKp)
             End If

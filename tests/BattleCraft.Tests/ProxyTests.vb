@@ -120,6 +120,8 @@ Public Class ProxyTests
         IRC.GrabGlobalIP("me", Bytes(":x!u@127.0.0.4 PRIVMSG #c :hi" & vbCrLf))
         Assert.Null(Consts.GlobalIP)
         IRC.GrabGlobalIP("me", Bytes(":x!u@127.0.0.4 JOIN :#c" & vbCrLf))
-        Assert.Equal(IPAddress.Parse("127.0.0.4"), Consts.GlobalIP)
+        Assert.Null(Consts.GlobalIP)
+        IRC.GrabGlobalIP("me", Bytes(":me!u@127.0.0.5 JOIN :#c" & vbCrLf))
+        Assert.Equal(IPAddress.Parse("127.0.0.5"), Consts.GlobalIP)
     End Sub
 End Class
