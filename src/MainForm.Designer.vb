@@ -319,6 +319,7 @@ Partial Class MainForm
         '
         'List_CHANNEL
         '
+        Me.List_CHANNEL.ContextMenuStrip = ContextMenuStrip4
         Me.List_CHANNEL.FormattingEnabled = True
         Me.List_CHANNEL.ItemHeight = 12
         Me.List_CHANNEL.Location = New System.Drawing.Point(0, 0)
@@ -359,7 +360,6 @@ Partial Class MainForm
         '
         'TabMenu
         '
-        Me.TabMenu.ContextMenuStrip = ContextMenuStrip4
         Me.TabMenu.Controls.Add(Me.Tab_Channel)
         Me.TabMenu.Controls.Add(Me.Tab_IPAddress)
         Me.TabMenu.Controls.Add(Me.Tab_Ports)

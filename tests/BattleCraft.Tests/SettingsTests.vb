@@ -91,6 +91,8 @@ Public Class SettingsTests
            End Sub)
         Assert.Empty(Items(F.List_CHANNEL))
         Assert.Equal("#gamma", Clipboard())
+        Assert.Same(F.List_CHANNEL.ContextMenuStrip, F.Menu_CHList_CUT.Owner)
+        Assert.Null(F.TabMenu.ContextMenuStrip)
         UI(Sub() F.HideWindow())
     End Sub
 
