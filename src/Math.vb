@@ -28,7 +28,8 @@ Public Class Math
     End Function
 
     ''' <summary>
-    ''' Counts equal positions only when the lengths match, then compares the count with A's length.
+    ''' Arrays of different lengths differ; otherwise counts equal positions and compares the count
+    ''' with A's length.
     ''' </summary>
     Public Shared Function IsBytesSame(ByRef A() As Byte, ByRef B() As Byte) As Boolean
         Dim ALen As Integer = A.Length
@@ -39,6 +40,8 @@ Public Class Math
             For i As Integer = 0 To ALen - 1
                 If A(i) = B(i) Then CNT += 1
             Next
+        Else
+            Return False
         End If
 
         Select Case CNT

@@ -57,6 +57,7 @@ Public Class IrcDetectionTests
             Next
             Assert.Equal({"p22 127.0.0.22", "p23 127.0.0.23"}, Rows(F))
             Assert.Equal({"p22", "p23"}, Consts.Preference.IP_LIST.Select(Function(U) U.Name))
+            Assert.False(BattleCraft.Math.IsBytesSame({}, {127, 0, 0, 22}))
         Finally
             Consts.Preference.IPLIST_MAX = 9
         End Try
