@@ -11,9 +11,9 @@ Module UPnPClient
         Dim Nics As NetworkInterface() = NetworkInterface.GetAllNetworkInterfaces
         For Each ni As NetworkInterface In Nics
             Try
-                ' Only the first unicast address of each interface is used as the internal client.
-                ' An interface with none throws here and is skipped.
-                Dim LocalMachineIP As String = ni.GetIPProperties.UnicastAddresses(0).Address.ToString
+                ' Only the first IPv4 unicast address of each interface is used as the internal
+                ' client. An interface with none throws here and is skipped.
+                Dim LocalMachineIP As String = ni.GetIPProperties.UnicastAddresses.First(Function(u) u.Address.AddressFamily = AddressFamily.InterNetwork).Address.ToString
                 For Each gateway As GatewayIPAddressInformation In ni.GetIPProperties.GatewayAddresses
                     Try
                         ' Every gateway is tried in turn; a failure on one is swallowed and the
@@ -128,22 +128,23 @@ Module UPnPClient
                                     "MX:3" & vbCrLf & vbCrLf & vbCrLf
 
 
-            Dim sock As New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
-            Dim iep As New IPEndPoint(IPAddress.Parse(firewallIP), 1900)
-            ' Without the 5 second timeout, ReceiveFrom would block forever when the gateway never
-            ' answers; with it, the exception leaves response empty.
-            sock.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReceiveTimeout, 5000)
-            Dim req As Byte() = Encoding.ASCII.GetBytes(strReq)
+            Using sock As New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
+                Dim iep As New IPEndPoint(IPAddress.Parse(firewallIP), 1900)
+                ' Without the 5 second timeout, ReceiveFrom would block forever when the gateway never
+                ' answers; with it, the exception leaves response empty.
+                sock.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReceiveTimeout, 5000)
+                Dim req As Byte() = Encoding.ASCII.GetBytes(strReq)
 
-            sock.SendTo(req, req.Length, SocketFlags.None, iep)
+                sock.SendTo(req, req.Length, SocketFlags.None, iep)
 
-            Dim localIP As New IPEndPoint(IPAddress.Any, 0)
-            Dim ep As EndPoint = localIP
-            ' Only one datagram of up to 1024 bytes is read; the whole buffer is decoded, so
-            ' unused bytes become trailing NUL characters.
-            Dim res(1023) As Byte
-            Dim resAvailable As Integer = sock.ReceiveFrom(res, ep)
-            response = Encoding.ASCII.GetString(res)
+                Dim localIP As New IPEndPoint(IPAddress.Any, 0)
+                Dim ep As EndPoint = localIP
+                ' Only one datagram of up to 1024 bytes is read; the whole buffer is decoded, so
+                ' unused bytes become trailing NUL characters.
+                Dim res(1023) As Byte
+                Dim resAvailable As Integer = sock.ReceiveFrom(res, ep)
+                response = Encoding.ASCII.GetString(res)
+            End Using
         Catch
         End Try
 
