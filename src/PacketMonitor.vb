@@ -66,7 +66,7 @@ Public Class PacketMonitor
             RaiseEvent RaiseMonitor(Monitor)
 
         Catch ex As Exception
-
+            Monitor.worksocket.Close()
         End Try
 
     End Sub

@@ -88,9 +88,9 @@ Public Class WC3
                 ReDim Preserve RawByte(br_len - 1)
 
                 IRC_SendMsg.GetMapPath(System.IO.Path.GetFileName(GrabMap(RawByte)), APP.IRC.P)
-
-                br.Close()
             Catch ex As Exception
+            Finally
+                br.Close()
             End Try
         End Sub
     End Class

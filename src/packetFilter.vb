@@ -75,7 +75,7 @@ Public Class PacketFilter
                 If LastGameId <> data(12) Then
                     LastGameId = data(12)
                     ' 「新しいゲームが始まったよ」パケットがくる
-                    Sleep.AsyncSleep(1000, Nothing, AddressOf ResetGameId)
+                    Sleep.AsyncSleep(1000, LastGameId, AddressOf ResetGameId)
                     Return True
                 Else
                     Return False ' 同じGameIDが飛んできた
@@ -88,8 +88,9 @@ Public Class PacketFilter
         End If
     End Function
 
-    Private Shared Sub ResetGameId()
-        LastGameId = 0
+    Private Shared Sub ResetGameId(ByVal ar As IAsyncResult)
+        ' A later game's id is left for its own reset.
+        If LastGameId = ar.AsyncState Then LastGameId = 0
     End Sub
 
 #End Region

@@ -9,7 +9,8 @@ Module Port_Forwarding
 
     Private Delegate Function ThreadMethodDlg(ByVal port() As Integer) As PortForwarding
     ''' <summary>
-    ''' Open and Close share this field, and PortCallback ends each call through it.
+    ''' Open and Close share this field; PortCallback ends each call through the delegate that
+    ''' began it.
     ''' </summary>
     Private threadMethodDlgInstance As ThreadMethodDlg
 
@@ -73,7 +74,7 @@ Module Port_Forwarding
             ' Only a fully successful task sets WORK_UPnP and refreshes the title; failures and
             ' exceptions change nothing. The title is refreshed on the form's own thread, whose
             ' MainForm is the one shown.
-            If threadMethodDlgInstance.EndInvoke(ar).Success Then
+            If CType(CType(ar, Runtime.Remoting.Messaging.AsyncResult).AsyncDelegate, ThreadMethodDlg).EndInvoke(ar).Success Then
                 Consts.WORK_UPnP = True
                 Application.OpenForms(0).Invoke(New PacketMonitor.InvokeDelegate(AddressOf PacketMonitor.SetLabelTitle))
             End If
