@@ -179,7 +179,6 @@ Public Class MainForm
         Param = Param.TrimEnd(" "c)
         Dim STR As String = StrConv(Param, VbStrConv.Lowercase)
         Lst.Visible = False
-        Dim Continuar As Boolean = True
         Dim Same As Integer = SameOnListID(Lst, STR)
         If Same >= 0 Then Lst.Items.RemoveAt(Same)
         ' Matching is case-insensitive after trimming spaces; a duplicate is removed before the
@@ -417,10 +416,7 @@ Public Class MainForm
         Me.BTN_SAVE.Enabled = True
     End Sub
 
-    ''' <summary>
-    ''' Despite its name, this handles the channel list's Copy item.
-    ''' </summary>
-    Private Sub ToolStripMenuItem6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MENU_CHList_COPY.Click
+    Private Sub Menu_CHList_COPY_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MENU_CHList_COPY.Click
         COPY_LIST(Me.List_CHANNEL)
     End Sub
 
@@ -446,15 +442,15 @@ Public Class MainForm
         ' Only CRLF ends a line. Each line is either "name<TAB>ip", as COPY_LISTView writes it, or
         ' a bare address. Bad lines are skipped without an error, and empty lines are ignored by
         ' ADDIP_ToList.
-        Dim x1() As String = Split(STR, vbCrLf)
-        Dim x2() As String
+        Dim Lines() As String = Split(STR, vbCrLf)
+        Dim Fields() As String
         Dim I As Integer
-        For I = 0 To x1.Length - 1
-            x2 = Split(x1(I), vbTab)
-            If x2.Length > 1 Then
-                ADDIP_ToList(x2(0), x2(1), False, True)
+        For I = 0 To Lines.Length - 1
+            Fields = Split(Lines(I), vbTab)
+            If Fields.Length > 1 Then
+                ADDIP_ToList(Fields(0), Fields(1), False, True)
             Else
-                ADDIP_ToList("", x1(I), False, True)
+                ADDIP_ToList("", Lines(I), False, True)
             End If
 
         Next
@@ -564,7 +560,7 @@ Public Class MainForm
         End If
     End Sub
 
-    Private Sub ToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles AboutBC.Click
+    Private Sub AboutBC_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles AboutBC.Click
         Credit.Show()
     End Sub
 
