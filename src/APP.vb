@@ -102,7 +102,7 @@ Public Class APP
     ''' </summary>
     Public Shared Function CheckSettingChanged() As Boolean
         If MainForm.BTN_SAVE.Enabled Then
-            Dim ANS As Integer = MsgBox("設定は変更されています。保存しますか？", MsgBoxStyle.OkCancel Or MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.Information, Name & " - " & Version)
+            Dim ANS As Integer = MsgBox("設定は変更されています。保存しますか？", MsgBoxStyle.YesNoCancel Or MsgBoxStyle.Information, Name & " - " & Version)
             If ANS = MsgBoxResult.Yes Then
                 Preferences.Preferences.SavePreference()
             ElseIf ANS = MsgBoxResult.No Then
@@ -142,39 +142,39 @@ Public Class APP
 
     ''' <summary>
     ''' ID 5 warns and continues; every other ID, including unknown ones, ends the process. Only ID
-    ''' 2 saves settings first. BTN 16 is the critical icon, 48 the exclamation icon.
+    ''' 2 saves settings first.
     ''' </summary>
     Public Shared Sub RaiseErr(ByRef ID As Integer)
         Dim ERRMSG As String = ""
         Dim ERRTITLE As String = Name & " " & Version
-        Dim BTN As Integer
+        Dim BTN As MsgBoxStyle
         Dim EXIT_F As Boolean = False
         Dim EMERGENCY_F As Boolean = False
 
         Select Case ID
             Case 1
                 ERRMSG = "IPアドレスが取得できません。プログラムを終了します。"
-                BTN = 16
+                BTN = MsgBoxStyle.Critical
                 EXIT_F = True
             Case 2
                 ERRMSG = "ソケットの初期化に失敗したか、プロミスキャスモードが利用できません。プログラムを終了します。"
-                BTN = 16
+                BTN = MsgBoxStyle.Critical
                 EXIT_F = True
                 EMERGENCY_F = True
             Case 3
                 ERRMSG = "二重起動はできません。"
-                BTN = 48
+                BTN = MsgBoxStyle.Exclamation
                 EXIT_F = True
             Case 4
                 ERRMSG = "config.xml が破損しています。プログラムを終了します。"
-                BTN = 16
+                BTN = MsgBoxStyle.Critical
                 EXIT_F = True
             Case 5
                 ERRMSG = "値が不正です"
-                BTN = 48
+                BTN = MsgBoxStyle.Exclamation
             Case Else
                 ERRMSG = "不明なエラーです。ID = " & ID
-                BTN = 16
+                BTN = MsgBoxStyle.Critical
                 EXIT_F = True
         End Select
 

@@ -82,10 +82,10 @@ Public Class PacketMonitor
         ' to the received length.
         Try
             'パケスニ準備
-            Monitor.buffer = New Byte(&HFFF) {}
+            Monitor.buffer = New Byte(StateObject.BufferSize - 1) {}
 
             'パケスニスタート
-            Monitor.worksocket.BeginReceive(Monitor.buffer, 0, &H1000, SocketFlags.None, AddressOf ReceiveMonitorCallback, Monitor)
+            Monitor.worksocket.BeginReceive(Monitor.buffer, 0, StateObject.BufferSize, SocketFlags.None, AddressOf ReceiveMonitorCallback, Monitor)
 
             ' This runs once per received packet and waits on the UI thread.
             Progress()

@@ -60,11 +60,9 @@ Public Class Proxy
 
     Private Sub Remote_Receive() Handles Me.RemoteReceive
         Dim D As New DataStructure
-        ' The buffer has 65535 bytes (indexes 0 to 65534), which matches the UInt16.MaxValue count
-        ' passed to BeginReceive.
-        ReDim D.rawByte(65534)
+        ReDim D.rawByte(DataStructure.BufferSize - 1)
         Try
-            Proxy_Sockets.ToRemote.BeginReceive(D.rawByte, 0, UInt16.MaxValue, SocketFlags.None, New AsyncCallback(AddressOf RecievedFromRemote), D)
+            Proxy_Sockets.ToRemote.BeginReceive(D.rawByte, 0, DataStructure.BufferSize, SocketFlags.None, New AsyncCallback(AddressOf RecievedFromRemote), D)
         Catch e As Exception
             RaiseEvent Disconnected()
             Return
@@ -73,9 +71,9 @@ Public Class Proxy
 
     Private Sub Local_Receive() Handles Me.LocalReceive
         Dim D As New DataStructure
-        ReDim D.rawByte(65534)
+        ReDim D.rawByte(DataStructure.BufferSize - 1)
         Try
-            Proxy_Sockets.ToLocal.BeginReceive(D.rawByte, 0, UInt16.MaxValue, SocketFlags.None, New AsyncCallback(AddressOf RecievedFromLocal), D)
+            Proxy_Sockets.ToLocal.BeginReceive(D.rawByte, 0, DataStructure.BufferSize, SocketFlags.None, New AsyncCallback(AddressOf RecievedFromLocal), D)
         Catch e As Exception
             RaiseEvent Disconnected()
             Return

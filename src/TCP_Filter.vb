@@ -15,7 +15,7 @@ Public Class TCP_Filter
         ' Header Length:
         '       H45, H5Eおよび、H4000以外の場合、
         '       オプションが存在するから処理をおとす
-        Dim IpHeaderLAngth As Byte = Packet.HeaderLength(rawByte, 1)
+        Dim IpHeaderLAngth As Byte = Packet.HeaderLength(rawByte, HeaderType.TCP)
 
         Dim TCPDataArea() As Byte = Math.PeekByte(rawByte, IpHeaderLAngth)
 
@@ -34,7 +34,6 @@ Public Class TCP_Filter
                 End If
                 Analyse(DATA)
             ElseIf APP.IRC IsNot Nothing Then
-                ' 30 here is decimal, unlike the hex codes passed elsewhere.
                 If WC3.IsWC3Packet(DATA, 30) And APP.IRC.P.Connected And Consts.Preference.IndicateJoinedPeople Then
                     WC3.GrabJoinPacket(DATA, rawPacket.GetLocalIP(rawByte))
                 End If

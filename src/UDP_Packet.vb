@@ -17,7 +17,7 @@ Public Class UDP_Packet
         ' Header Length:
         '       H45, H5Eおよび、H4000以外の場合、
         '       オプションが存在するから処理をおとす
-        Dim IpHeaderLAngth As Byte = Packet.HeaderLength(rawByte, 0)
+        Dim IpHeaderLAngth As Byte = Packet.HeaderLength(rawByte, HeaderType.IP)
         ' UDPヘッダーの内、Port番号のみ取得
         ' 送信元ポート
         '  rawByte(IpHeaderLAngth + 0), rawByte(IpHeaderLAngth + 1)

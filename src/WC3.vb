@@ -109,8 +109,8 @@ Public Class WC3
             DS.RemotePort = RemotePort
             DS.LocalPort = LocalPort
             DS.ByteCarring = data
-            DS.rawByte = New Byte(65534) {}
-            DS.workSocket.BeginReceive(DS.rawByte, 0, 65535, SocketFlags.None, _
+            DS.rawByte = New Byte(DataStructure.BufferSize - 1) {}
+            DS.workSocket.BeginReceive(DS.rawByte, 0, DataStructure.BufferSize, SocketFlags.None, _
                                        New AsyncCallback(AddressOf SearchReceived), DS) 'Raise a async receiving provided by .NET Framework. 
             ' The socket closes after 1 second whether or not a reply came; this ends the pending
             ' receive, EndReceive throws and no resend follows.

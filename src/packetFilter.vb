@@ -51,7 +51,7 @@ Public Class PacketFilter
 
         ' The game payload follows the 8-byte UDP header.
         Dim data() As Byte = Math.PeekByte(rawByte, 8, rawByte.Length - 8)
-        If WC3.IsWC3Packet(data, &H2F) Then
+        If WC3.IsWC3Packet(data, WC3.PacketID.SearchGame) Then
             Return True
         Else
             Return False
@@ -70,7 +70,7 @@ Public Class PacketFilter
         If REQUEST <> 6112 Then Return False
 
         Dim data() As Byte = Math.PeekByte(rawByte, 8, rawByte.Length - 8)
-        If WC3.IsWC3Packet(data, &H31) Then
+        If WC3.IsWC3Packet(data, WC3.PacketID.CreateGame) Then
             If data.Length > 13 Then
                 If LastGameId <> data(12) Then
                     LastGameId = data(12)
