@@ -100,16 +100,16 @@ Module UPnPClient
         Return False
     End Function
 
-    Function GetPortStatus(ByVal machineIP As String, ByVal firewallIP As String, ByVal closePort As Integer, ByVal protocol As ProtocolType, ByVal Description As String) As Boolean
+    Function GetPortStatus(ByVal machineIP As String, ByVal firewallIP As String, ByVal port As Integer, ByVal protocol As ProtocolType, ByVal Description As String) As Boolean
         Dim gatewayPort As Integer = -1
 
         Dim services As String = getServicesFromDevice(firewallIP, gatewayPort)
 
         If gatewayPort < 0 Then Return False
 
-        If GetPortFromService(services, "urn:schemas-upnp-org:service:WANIPConnection:1", firewallIP, gatewayPort, closePort, protocol, Description) Then Return True
+        If GetPortFromService(services, "urn:schemas-upnp-org:service:WANIPConnection:1", firewallIP, gatewayPort, port, protocol, Description) Then Return True
 
-        If GetPortFromService(services, "urn:schemas-upnp-org:service:WANPPPConnection:1", firewallIP, gatewayPort, closePort, protocol, Description) Then Return True
+        If GetPortFromService(services, "urn:schemas-upnp-org:service:WANPPPConnection:1", firewallIP, gatewayPort, port, protocol, Description) Then Return True
 
         Return False
     End Function
@@ -165,14 +165,14 @@ Module UPnPClient
         ' The port comes from the description URL and is reused for the control requests below.
         resPort = resUri.Port
 
-        Dim req2 As WebClient = New WebClient
+        Dim client As WebClient = New WebClient
         Try
-            Dim ret As String = req2.DownloadString(s)
+            Dim ret As String = client.DownloadString(s)
             Return ret
         Catch ex As Exception
             Console.WriteLine(ex.Message)
         Finally
-            req2.Dispose()
+            client.Dispose()
         End Try
 
         Return ""
@@ -181,11 +181,11 @@ Module UPnPClient
     Private Function openPortFromService(ByVal services As String, ByVal serviceType As String, ByVal machineIP As String, ByVal firewallIP As String, ByVal gatewayPort As Integer, ByVal portToForward As Integer, ByVal protocol As ProtocolType) As Boolean
         If services.Length = 0 Then Return False
 
-        Dim underlyingPath As Integer = services.IndexOf(serviceType)
+        Dim serviceIndex As Integer = services.IndexOf(serviceType)
 
-        If underlyingPath = -1 Then Return False
+        If serviceIndex = -1 Then Return False
 
-        Dim controlUrlPath As String = services.Substring(underlyingPath)
+        Dim controlUrlPath As String = services.Substring(serviceIndex)
 
         Dim controlTagBegin As String = "<controlURL>"
         Dim controlTagEnd As String = "</controlURL>"
@@ -239,14 +239,14 @@ Module UPnPClient
         Return True
     End Function
 
-    Private Function closePortFromService(ByVal services As String, ByVal serviceType As String, ByVal firewallIP As String, ByVal gatewayPort As Integer, ByVal portToForward As Integer, ByVal protocol As ProtocolType) As Boolean
+    Private Function closePortFromService(ByVal services As String, ByVal serviceType As String, ByVal firewallIP As String, ByVal gatewayPort As Integer, ByVal port As Integer, ByVal protocol As ProtocolType) As Boolean
         If services.Length = 0 Then Return False
 
-        Dim underlyingPath As Integer = services.IndexOf(serviceType)
+        Dim serviceIndex As Integer = services.IndexOf(serviceType)
 
-        If underlyingPath = -1 Then Return False
+        If serviceIndex = -1 Then Return False
 
-        Dim controlUrlPath As String = services.Substring(underlyingPath)
+        Dim controlUrlPath As String = services.Substring(serviceIndex)
 
         Dim controlTagBegin As String = "<controlURL>"
         Dim controlTagEnd As String = "</controlURL>"
@@ -257,7 +257,7 @@ Module UPnPClient
         Dim head As String = "<s:Envelope xmlns:s=""http://schemas.xmlsoap.org/soap/envelope/ " + _
                              """ s:encodingStyle=""http://schemas.xmlsoap.org/soap/encoding/ " + _
                              """><s:Body><u:DeletePortMapping xmlns:u=""" + serviceType + """>"
-        Dim body As String = "<NewRemoteHost></NewRemoteHost><NewExternalPort>" + portToForward.ToString() + _
+        Dim body As String = "<NewRemoteHost></NewRemoteHost><NewExternalPort>" + port.ToString() + _
                              "</NewExternalPort><NewProtocol>" + _
                              protocol.ToString.ToUpper + "</NewProtocol>"
         Dim tail As String = "</u:DeletePortMapping></s:Body></s:Envelope>"
@@ -284,18 +284,18 @@ Module UPnPClient
         Dim resString As String = sr.ReadToEnd()
         sr.Close()
 
-        Console.WriteLine("Delete port forwarding:" + portToForward.ToString())
+        Console.WriteLine("Delete port forwarding:" + port.ToString())
         Return True
     End Function
 
-    Private Function GetPortFromService(ByVal services As String, ByVal serviceType As String, ByVal firewallIP As String, ByVal gatewayPort As Integer, ByVal portToForward As Integer, ByVal protocol As ProtocolType, ByVal Description As String) As Boolean
+    Private Function GetPortFromService(ByVal services As String, ByVal serviceType As String, ByVal firewallIP As String, ByVal gatewayPort As Integer, ByVal port As Integer, ByVal protocol As ProtocolType, ByVal Description As String) As Boolean
         If services.Length = 0 Then Return False
 
-        Dim underlyingPath As Integer = services.IndexOf(serviceType)
+        Dim serviceIndex As Integer = services.IndexOf(serviceType)
 
-        If underlyingPath = -1 Then Return False
+        If serviceIndex = -1 Then Return False
 
-        Dim controlUrlPath As String = services.Substring(underlyingPath)
+        Dim controlUrlPath As String = services.Substring(serviceIndex)
 
         Dim controlTagBegin As String = "<controlURL>"
         Dim controlTagEnd As String = "</controlURL>"
@@ -308,7 +308,7 @@ Module UPnPClient
                              """><s:Body><u:GetSpecificPortMappingEntry xmlns:u=""" + serviceType + """>"
         ' ProtocolType.Udp becomes "UDP" through ToString.ToUpper, which is the form the mapping
         ' action expects.
-        Dim body As String = "<NewRemoteHost></NewRemoteHost><NewExternalPort>" + portToForward.ToString() + _
+        Dim body As String = "<NewRemoteHost></NewRemoteHost><NewExternalPort>" + port.ToString() + _
                              "</NewExternalPort><NewProtocol>" + _
                              protocol.ToString.ToUpper + "</NewProtocol>"
         Dim tail As String = "</u:GetSpecificPortMappingEntry></s:Body></s:Envelope>"
