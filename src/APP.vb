@@ -37,7 +37,7 @@ Public Class APP
         Dim Message As String
         Dim Time As Integer
     End Structure
-    Private Delegate Sub InvokeString(ByVal Title As InvokeMessage)
+    Private Delegate Sub InvokeMessageDelegate(ByVal MSG As InvokeMessage)
 
     Private Shared Sub Invoke_EndInit()
         With MainForm
@@ -82,11 +82,11 @@ Public Class APP
         p.Message = MSG
         p.Time = Time
         ' The three values travel in one structure because the delegate takes a single argument.
-        Application.OpenForms(0).Invoke(New InvokeString(AddressOf Invoke_ShowMSG), p)
+        Application.OpenForms(0).Invoke(New InvokeMessageDelegate(AddressOf Invoke_ShowMSG), p)
     End Sub
 
-    Private Shared Sub Invoke_ShowMSG(ByVal Title As InvokeMessage)
-        ShowBaloon(Title.Title, Title.Message, Title.Time)
+    Private Shared Sub Invoke_ShowMSG(ByVal MSG As InvokeMessage)
+        ShowBaloon(MSG.Title, MSG.Message, MSG.Time)
     End Sub
 
     Public Shared Sub ShowBaloon(ByRef Title As String, ByRef Msg As String, ByRef Time As Integer)

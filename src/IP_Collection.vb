@@ -55,10 +55,10 @@ Public Class IP_Collection
         End Sub
 
         Public Shared Function GetNick(ByRef IPb As Byte()) As String
-            Dim TIP As New IPAddress(IPb)
+            Dim IP As New IPAddress(IPb)
 
-            If Hash.Contains(TIP) Then
-                Return Hash(TIP)
+            If Hash.Contains(IP) Then
+                Return Hash(IP)
             End If
 
             ' "???" means no nickname has been recorded for this address.

@@ -21,8 +21,8 @@ Public Class IRC
             ' Only MyNick's own JOIN with a user@host prefix matches. The last matching line in
             ' the chunk sets GlobalIP.
             If System.Text.RegularExpressions.Regex.IsMatch(str, "^:" & System.Text.RegularExpressions.Regex.Escape(MyNick) & "![^ ]+@[^ ]+ JOIN", Text.RegularExpressions.RegexOptions.IgnoreCase) Then
-                Dim NICKp As String = TCP_Filter.PeekHost(str)
-                Consts.GlobalIP = Socks.IsIPValid(NICKp)
+                Dim Host As String = TCP_Filter.PeekHost(str)
+                Consts.GlobalIP = Socks.IsIPValid(Host)
             End If
         Next str
     End Sub

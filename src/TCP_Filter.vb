@@ -15,11 +15,9 @@ Public Class TCP_Filter
         ' Header Length:
         '       H45, H5Eおよび、H4000以外の場合、
         '       オプションが存在するから処理をおとす
-        Dim IpHeaderLAngth As Byte = Packet.HeaderLength(rawByte, HeaderType.TCP)
+        Dim TCPDataOffset As Byte = Packet.HeaderLength(rawByte, HeaderType.TCP)
 
-        Dim TCPDataArea() As Byte = Math.PeekByte(rawByte, IpHeaderLAngth)
-
-        Dim DATA() As Byte = TCPDataArea
+        Dim DATA() As Byte = Math.PeekByte(rawByte, TCPDataOffset)
         ' Payloads of 10 bytes or fewer are ignored.
         If DATA.Length > 10 Then
             ' Check IRC

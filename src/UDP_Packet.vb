@@ -17,16 +17,16 @@ Public Class UDP_Packet
         ' Header Length:
         '       H45, H5Eおよび、H4000以外の場合、
         '       オプションが存在するから処理をおとす
-        Dim IpHeaderLAngth As Byte = Packet.HeaderLength(rawByte, HeaderType.IP)
+        Dim IpHeaderLength As Byte = Packet.HeaderLength(rawByte, HeaderType.IP)
         ' UDPヘッダーの内、Port番号のみ取得
         ' 送信元ポート
-        '  rawByte(IpHeaderLAngth + 0), rawByte(IpHeaderLAngth + 1)
+        '  rawByte(IpHeaderLength + 0), rawByte(IpHeaderLength + 1)
         ' 宛先ポート番号
-        Dim DestPort As UInt16 = CType(rawByte(IpHeaderLAngth + 2), UInt16) << 8 Or CType(rawByte(IpHeaderLAngth + 3), UInt16)
+        Dim DestPort As UInt16 = CType(rawByte(IpHeaderLength + 2), UInt16) << 8 Or CType(rawByte(IpHeaderLength + 3), UInt16)
 
         Dim Accept As Boolean = False
 
-        Dim SourcePort As UInt16 = CType(rawByte(IpHeaderLAngth), UInt16) << 8 Or CType(rawByte(IpHeaderLAngth + 1), UInt16)
+        Dim SourcePort As UInt16 = CType(rawByte(IpHeaderLength), UInt16) << 8 Or CType(rawByte(IpHeaderLength + 1), UInt16)
 
         '宛先ポートはAnyポートで監視中なので初期設定
         'このPortを設定している場合、パケットを転送する
@@ -43,7 +43,7 @@ Public Class UDP_Packet
         If Accept Then
             ' The forwarded data starts at the UDP header, not the payload. IsSearchGame,
             ' IsGameCreated and index 16 below all count from there.
-            Dim udpData() As Byte = Math.PeekByte(rawByte, IpHeaderLAngth, rawByte.Length - IpHeaderLAngth)
+            Dim udpData() As Byte = Math.PeekByte(rawByte, IpHeaderLength, rawByte.Length - IpHeaderLength)
             PacketForwarding.Raise(udpData, SourcePort, DestPort)
         End If
     End Sub

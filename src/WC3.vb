@@ -5,10 +5,10 @@ Public Class WC3
 
 
     Public Shared Sub GrabJoinPacket(ByRef rawByte() As Byte, ByRef RemoteIP() As Byte)
-        Dim IModule As String = IP_Collection.IP2Nick.GetNick(RemoteIP)
+        Dim IRCName As String = IP_Collection.IP2Nick.GetNick(RemoteIP)
         Dim WC3Name As String = GrabWC3Name(rawByte)
 
-        IRC_SendMsg.PlayerJoined(WC3Name, IModule, APP.IRC.P)
+        IRC_SendMsg.PlayerJoined(WC3Name, IRCName, APP.IRC.P)
     End Sub
 
 
@@ -52,17 +52,17 @@ Public Class WC3
         End Structure
 
         Public Shared Sub Raise(ByRef rawByte() As Byte, ByRef LocalPort As UShort, ByRef RemotePort As UShort)
-            Dim Plugin As New Carrier : With Plugin
+            Dim Search As New Carrier : With Search
                 .rawByte = rawByte : .RemotePort = RemotePort : .LocalPort = LocalPort
             End With
 
-            Sleep.AsyncSleep(1500, Plugin, AddressOf Awake)
+            Sleep.AsyncSleep(1500, Search, AddressOf Awake)
         End Sub
 
         Private Shared Sub Awake(ByVal ar As IAsyncResult)
-            Dim Plugin As Carrier = ar.AsyncState
+            Dim Search As Carrier = ar.AsyncState
 
-            AmISearching(Plugin.rawByte, Plugin.LocalPort, Plugin.RemotePort)
+            AmISearching(Search.rawByte, Search.LocalPort, Search.RemotePort)
         End Sub
 
     End Class
@@ -71,26 +71,26 @@ Public Class WC3
     Public Class AnnounceCreation
         Public Shared Sub Raise(ByRef version As Byte)
             Dim data(), RawByte() As Byte
-            Dim br As Socket
-            Dim br_len As Integer
+            Dim Sock As Socket
+            Dim RecvLen As Integer
 
             data = My.Resources.TellMeGamename
             data(8) = version
 
-            br = Packet.SendUDP(data, "127.0.0.1", 6112) 'Raise VFM Trap 
-            br.ReceiveTimeout = 1000
+            Sock = Packet.SendUDP(data, "127.0.0.1", 6112) 'Raise VFM Trap 
+            Sock.ReceiveTimeout = 1000
 
 
             'Check Infos
             ReDim RawByte(65534)
             Try
-                br_len = br.Receive(RawByte, RawByte.Length, 0) 'Receive FW's reply
-                ReDim Preserve RawByte(br_len - 1)
+                RecvLen = Sock.Receive(RawByte, RawByte.Length, 0) 'Receive FW's reply
+                ReDim Preserve RawByte(RecvLen - 1)
 
                 IRC_SendMsg.GetMapPath(System.IO.Path.GetFileName(GrabMap(RawByte)), APP.IRC.P)
             Catch ex As Exception
             Finally
-                br.Close()
+                Sock.Close()
             End Try
         End Sub
     End Class
@@ -168,29 +168,29 @@ Public Class WC3
     End Function
 
     Private Shared Function Transfer(ByRef d() As Byte) As String
-        Dim ba As Byte, b As Integer
-        Dim f As New List(Of Byte)
+        Dim Mask As Byte, Bit As Integer
+        Dim Decoded As New List(Of Byte)
         ' The first byte is copied unmasked; decoding stops at the first byte equal to 1.
-        f.Add(d(0))
+        Decoded.Add(d(0))
 
         For i = 1 To d.Length - 1
             If d(i) = 1 Then Exit For
             ' Each group of eight bytes starts with a mask byte; for the seven after it, a set bit
-            ' b keeps the byte and a clear bit takes one off. Example: mask &H03 then &H4E, &H4F
+            ' keeps the byte and a clear bit takes one off. Example: mask &H03 then &H4E, &H4F
             ' gives &H4E, &H4E.
-            b = (i - 1) Mod 8
-            If b > 0 Then
-                If (ba And System.Math.Pow(2, b)) Then
-                    f.Add(d(i))
+            Bit = (i - 1) Mod 8
+            If Bit > 0 Then
+                If (Mask And System.Math.Pow(2, Bit)) Then
+                    Decoded.Add(d(i))
                 Else
-                    f.Add(d(i) - 1)
+                    Decoded.Add(d(i) - 1)
                 End If
             Else
-                ba = d(i)
+                Mask = d(i)
             End If
         Next
 
-        Return Math.Byte2Str(f.ToArray, "iso-2022-jp")
+        Return Math.Byte2Str(Decoded.ToArray, "iso-2022-jp")
     End Function
 
 

@@ -46,8 +46,8 @@ Public Class PacketFilter
 
     Public Shared Function IsSearchGame(ByRef rawByte() As Byte) As Boolean
         ' The input starts at the UDP header, so bytes 2-3 are the big-endian destination port.
-        Dim REQUEST As UShort = CType(rawByte(2), UShort) << 8 Or rawByte(3)
-        If REQUEST <> 6112 Then Return False
+        Dim DestPort As UShort = CType(rawByte(2), UShort) << 8 Or rawByte(3)
+        If DestPort <> 6112 Then Return False
 
         ' The game payload follows the 8-byte UDP header.
         Dim data() As Byte = Math.PeekByte(rawByte, 8, rawByte.Length - 8)
@@ -66,8 +66,8 @@ Public Class PacketFilter
     ''' </summary>
     Public Shared Function IsGameCreated(ByRef rawByte() As Byte) As Boolean
 
-        Dim REQUEST As UShort = CType(rawByte(2), UShort) << 8 Or rawByte(3)
-        If REQUEST <> 6112 Then Return False
+        Dim DestPort As UShort = CType(rawByte(2), UShort) << 8 Or rawByte(3)
+        If DestPort <> 6112 Then Return False
 
         Dim data() As Byte = Math.PeekByte(rawByte, 8, rawByte.Length - 8)
         If WC3.IsWC3Packet(data, WC3.PacketID.CreateGame) Then
