@@ -3,7 +3,7 @@ Imports System.Windows.Forms
 Public Class APP
 
     Public Shared Name As String = Application.ProductName
-    Public Shared Version As String = Application.ProductVersion.ToString
+    Public Shared Version As String = Application.ProductVersion
     Public Shared Version_Name As String = Name & " - " & Version & vbCrLf & vbCrLf & "created by lanravia"
 
     Public Shared IRC As Proxy_IRC
@@ -19,7 +19,6 @@ Public Class APP
     ''' is replaced.
     ''' </summary>
     Public Shared Sub CreateNewProxy(ByRef RemoteHost As String, ByRef RemotePort As UInt16, ByRef LocalPort As UInt16) Handles MyClass.CreateProxy
-        IRC = Nothing
         IRC = New Proxy_IRC()
         IRC.Create(Consts.Preference.IRC_SERVER, Consts.Preference.IRC_REMOTEPORT, Consts.Preference.IRC_LOCALPORT)
     End Sub

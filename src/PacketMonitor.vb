@@ -101,7 +101,7 @@ Public Class PacketMonitor
     ''' <param name="ar">SnifSocket属</param>
     ''' <remarks></remarks>
     Private Sub ReceiveMonitorCallback(ByVal ar As IAsyncResult)
-        Dim Monitor As StateObject = CType(ar.AsyncState, StateObject)
+        Dim Monitor As StateObject = ar.AsyncState
 
         ' Once IRC is found on one address, monitors on every other address get TCPAllowed =
         ' False. The flag is set to True only in Create.

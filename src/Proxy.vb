@@ -105,7 +105,7 @@ Public Class Proxy
 
             ' GetMSG can send the welcome banner to the client. The server still receives
             ' d.rawByte as it was read.
-            Dim A() As Byte = IRC_SendMsg.Local.GetMSG(d.rawByte, Me)
+            IRC_SendMsg.Local.GetMSG(d.rawByte, Me)
             RaiseEvent SendToRemote(d.rawByte)
         Else
             RaiseEvent Dispose()

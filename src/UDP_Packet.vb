@@ -22,11 +22,11 @@ Public Class UDP_Packet
         ' 送信元ポート
         '  rawByte(IpHeaderLength + 0), rawByte(IpHeaderLength + 1)
         ' 宛先ポート番号
-        Dim DestPort As UInt16 = CType(rawByte(IpHeaderLength + 2), UInt16) << 8 Or CType(rawByte(IpHeaderLength + 3), UInt16)
+        Dim DestPort As UInt16 = CType(rawByte(IpHeaderLength + 2), UInt16) << 8 Or rawByte(IpHeaderLength + 3)
 
         Dim Accept As Boolean = False
 
-        Dim SourcePort As UInt16 = CType(rawByte(IpHeaderLength), UInt16) << 8 Or CType(rawByte(IpHeaderLength + 1), UInt16)
+        Dim SourcePort As UInt16 = CType(rawByte(IpHeaderLength), UInt16) << 8 Or rawByte(IpHeaderLength + 1)
 
         '宛先ポートはAnyポートで監視中なので初期設定
         'このPortを設定している場合、パケットを転送する
@@ -128,7 +128,7 @@ Public Class UDP_Packet
                 ' each new address word gives the checksum for the new destination. Example: old
                 ' sum 0x1234, new words 0xC0A8 and 0x0001: 0x1234 + 0x3F57 + 0xFFFE = 0x15189,
                 ' which folds to 0x518A.
-                Dim sum As UInt32 = (CType(OldSum(0), UInt16) << 8) Or CType(OldSum(1), UInt16)
+                Dim sum As UInt32 = (CType(OldSum(0), UInt16) << 8) Or OldSum(1)
                 sum = sum + (&HFFFF Xor (CType(RemoteIP(0), UInt16) << 8 Or RemoteIP(1))) + (&HFFFF Xor (CType(RemoteIP(2), UInt16) << 8 Or RemoteIP(3)))
                 ' Two folds are needed because the first fold can itself carry past 16 bits.
                 sum = (sum And &HFFFF&) + (sum >> 16)

@@ -150,11 +150,7 @@ Public Class WC3
 
 
     Private Shared Function GrabMap(ByRef b() As Byte) As String
-        Dim Pos, Pos2 As Integer
-
-        Pos = Nothing
-
-        Pos2 = UBound(b)
+        Dim Pos As Integer
 
         ' Map data starts 17 bytes after the first zero found from offset 20; with no zero, Pos
         ' stays 0.

@@ -137,12 +137,11 @@ Module UPnPClient
 
                 sock.SendTo(req, req.Length, SocketFlags.None, iep)
 
-                Dim localIP As New IPEndPoint(IPAddress.Any, 0)
-                Dim ep As EndPoint = localIP
+                Dim ep As EndPoint = New IPEndPoint(IPAddress.Any, 0)
                 ' Only one datagram of up to 1024 bytes is read; the whole buffer is decoded, so
                 ' unused bytes become trailing NUL characters.
                 Dim res(1023) As Byte
-                Dim resAvailable As Integer = sock.ReceiveFrom(res, ep)
+                sock.ReceiveFrom(res, ep)
                 response = Encoding.ASCII.GetString(res)
             End Using
         Catch
@@ -167,8 +166,7 @@ Module UPnPClient
 
         Dim client As WebClient = New WebClient
         Try
-            Dim ret As String = client.DownloadString(s)
-            Return ret
+            Return client.DownloadString(s)
         Catch ex As Exception
             Console.WriteLine(ex.Message)
         Finally
@@ -231,7 +229,7 @@ Module UPnPClient
         Dim soapRes As WebResponse = soapReq.GetResponse()
 
         Dim sr As New StreamReader(soapRes.GetResponseStream())
-        Dim resString As String = sr.ReadToEnd()
+        sr.ReadToEnd()
         sr.Close()
 
         Console.WriteLine("Setting port forwarding:" + portToForward.ToString())
@@ -281,7 +279,7 @@ Module UPnPClient
         Dim soapRes As WebResponse = soapReq.GetResponse()
 
         Dim sr As New StreamReader(soapRes.GetResponseStream())
-        Dim resString As String = sr.ReadToEnd()
+        sr.ReadToEnd()
         sr.Close()
 
         Console.WriteLine("Delete port forwarding:" + port.ToString())
