@@ -1,5 +1,5 @@
 ''' <summary>
-''' The errors that end the program (J18), seen in a copy of it run as its own process, as the
+''' The errors that end the program, seen in a copy of it run as its own process, as the
 ''' start runs it: through a copy of Mono named after the program. Its message box is answered on
 ''' the display with xdotool.
 ''' </summary>

@@ -1,5 +1,5 @@
 ''' <summary>
-''' IRC detection and address learning (J11) and the relay switch that follows it (J7), fed
+''' IRC detection and address learning and the relay switch that follows it, fed
 ''' through PacketFilter.Entry as the packet monitor would.
 ''' </summary>
 Public Class IrcDetectionTests

@@ -1,5 +1,5 @@
 ''' <summary>
-''' The IRC proxy (J14), the game announce (J15) and the join notice (J16), against ngircd on
+''' The IRC proxy, the game announce and the join notice, against ngircd on
 ''' 127.0.0.1:6667.
 ''' </summary>
 Public Class ProxyTests

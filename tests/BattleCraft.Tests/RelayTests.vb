@@ -1,5 +1,5 @@
 ''' <summary>
-''' The UDP relay (J12) and the realtime game search (J13), fed through PacketFilter.Entry.
+''' The UDP relay and the realtime game search, fed through PacketFilter.Entry.
 ''' </summary>
 Public Class RelayTests
 

@@ -1,5 +1,5 @@
 ''' <summary>
-''' The settings window and its lists (J2-J6), reached through the tray menu and the controls.
+''' The settings window and its lists, reached through the tray menu and the controls.
 ''' </summary>
 Public Class SettingsTests
     ''' <summary>

@@ -1,5 +1,5 @@
 ''' <summary>
-''' The tray menu's about and quit items (J8, J9) and the status tab (J10).
+''' The tray menu's about and quit items and the status tab.
 ''' </summary>
 Public Class TrayTests
     <Fact>
