@@ -3,11 +3,11 @@ Imports System.Net
 
 Public Class IP_Collection
     Public Shared Sub Add(ByRef Name As String, ByRef HostName As String)
-        Dim IP0 As IPAddress = Socks.IsIPValid(HostName)
-        If IP0 Is Nothing = False Then
+        Dim IP As IPAddress = Socks.IsIPValid(HostName)
+        If IP Is Nothing = False Then
             Dim UI As New UserInfo
             UI.Name = Name
-            UI.IP = IP0.GetAddressBytes
+            UI.IP = IP.GetAddressBytes
             ' Invoke runs the update on the thread that owns the first open form, so at least one
             ' form must be open when this is called.
             Application.OpenForms(0).Invoke(New InvokeDelegate(AddressOf Invoke_SetIP), UI)
@@ -42,14 +42,14 @@ Public Class IP_Collection
         Public Shared Hash As New Hashtable
 
         Public Shared Sub Add(ByRef Host As String, ByVal Nickname As String)
-            Dim IP0 As IPAddress = Socks.IsIPValid(Host)
-            If IP0 Is Nothing = False Then
+            Dim IP As IPAddress = Socks.IsIPValid(Host)
+            If IP Is Nothing = False Then
                 ' The Hashtable is keyed on IPAddress values; a later Add for the same address
                 ' replaces the nickname.
-                If Hash.Contains(IP0) = False Then
-                    Hash.Add(IP0, Nickname)
+                If Hash.Contains(IP) = False Then
+                    Hash.Add(IP, Nickname)
                 Else
-                    Hash(IP0) = Nickname
+                    Hash(IP) = Nickname
                 End If
             End If
         End Sub
